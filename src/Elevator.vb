@@ -183,10 +183,12 @@ Public Class CV16LN
                         Select Case plate_left_Z
                             Case 0
                                 If Not plate_left_prop = Nothing Then
-                                    ' Each step is 0.1, so raising takes about 28 frames. The X
+                                    ' Each step is 0.1, so raising takes 28 frames. The X
                                     ' rotation is plate_left_Z * -20, which gives about -56
-                                    ' degrees at 2.8.
-                                    Do Until plate_left_Z >= 2.8
+                                    ' degrees at 2.8. The loop ends half a step short of 2.8, as
+                                    ' the summed steps fall just under 2.8 and one more would end
+                                    ' at 2.9.
+                                    Do Until plate_left_Z >= 2.75
                                         plate_left_Z += 0.1
                                         Helper.AttachTo(plate_left_prop, liaoning, liaoning.GetBoneIndex("mod_col_5"), New Vector3(0, 0, 0), New Vector3(plate_left_Z * -20, 0, 0))
                                         Wait(1)
@@ -214,7 +216,7 @@ Public Class CV16LN
                         Select Case plate_right_Z
                             Case 0
                                 If Not plate_right_prop = Nothing Then
-                                    Do Until plate_right_Z >= 2.8
+                                    Do Until plate_right_Z >= 2.75
                                         plate_right_Z += 0.1
                                         Helper.AttachTo(plate_right_prop, liaoning, liaoning.GetBoneIndex("misc_a"), New Vector3(0, 0, 0), New Vector3(plate_right_Z * -20, 0, 0))
                                         Wait(1)
@@ -240,7 +242,7 @@ Public Class CV16LN
                         Select Case plate_rear_Z
                             Case 0
                                 If Not plate_rear_prop = Nothing Then
-                                    Do Until plate_rear_Z >= 2.8
+                                    Do Until plate_rear_Z >= 2.75
                                         plate_rear_Z += 0.1
                                         Helper.AttachTo(plate_rear_prop, liaoning, liaoning.GetBoneIndex("misc_b"), New Vector3(0, 0, 0), New Vector3(plate_rear_Z * -20, 0, 0))
                                         Wait(1)
@@ -430,7 +432,7 @@ Public Class CV16LN
             Helper.AttachTo(extra, liaoning, liaoning.GetBoneIndex("chassis"), Vector3.Zero, Vector3.Zero)
 
             ' These calls run after every part is attached and before the plate is marked ready.
-            AttachLN.a()
+            AttachLN.spawnDefault()
             AttachXtra.c()
 
             ' This is set last, so if any earlier step throws, the plate stays unchanged and the
