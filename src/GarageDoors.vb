@@ -27,21 +27,8 @@ Public Class GarageDoors
     Public Sub OnTick(o As Object, e As EventArgs) Handles MyClass.Tick
         Try
             If Not CV16LN.liaoning = Nothing Then
-                ' The same distances as the elevators that CV16LN moves.
-                If World.GetDistance(CV16LN.liaoning.GetBoneCoord("mod_col_3"), CV16LN.player.Position) <= 15 Or _
-                World.GetDistance(CV16LN.liaoning.GetBoneCoord("mod_col_1"), CV16LN.player.Position) <= 15 Then
-                    Helper.DisplayHelpTextThisFrame(CV16LN.helpEle, -1)
-                    If Game.IsControlJustPressed(0, 58) Then
-                        grg_doorf_Z = MoveDoor(grg_doorf_prop, "mod_col_3", grg_doorf_Z)
-                    End If
-                End If
-                If World.GetDistance(CV16LN.liaoning.GetBoneCoord("mod_col_4"), CV16LN.player.Position) <= 15 Or _
-                World.GetDistance(CV16LN.liaoning.GetBoneCoord("mod_col_2"), CV16LN.player.Position) <= 15 Then
-                    Helper.DisplayHelpTextThisFrame(CV16LN.helpEle, -1)
-                    If Game.IsControlJustPressed(0, 58) Then
-                        grg_doorr_Z = MoveDoor(grg_doorr_prop, "mod_col_4", grg_doorr_Z)
-                    End If
-                End If
+                grg_doorf_Z = UseDoor(grg_doorf_prop, "mod_col_3", "mod_col_1", grg_doorf_Z)
+                grg_doorr_Z = UseDoor(grg_doorr_prop, "mod_col_4", "mod_col_2", grg_doorr_Z)
             End If
         Catch ex As Exception
             Logger.Log(ex.Message & " " & ex.StackTrace)
@@ -49,9 +36,19 @@ Public Class GarageDoors
     End Sub
 
     ''' <summary>
-    ''' Opens a closed door or closes an open one, a step each frame, and returns its new height.
+    ''' Within 15 of the door's bone or of its elevator's, as for CV16LN's elevators, the help text
+    ''' shows, and control 58 opens a closed door or closes an open one, a step each frame. Returns
+    ''' the door's new height.
     ''' </summary>
-    Private Function MoveDoor(door As Prop, bone As String, z As Single) As Single
+    Private Function UseDoor(door As Prop, bone As String, elevatorBone As String, z As Single) As Single
+        If World.GetDistance(CV16LN.liaoning.GetBoneCoord(bone), CV16LN.player.Position) > 15 And _
+        World.GetDistance(CV16LN.liaoning.GetBoneCoord(elevatorBone), CV16LN.player.Position) > 15 Then
+            Return z
+        End If
+        Helper.DisplayHelpTextThisFrame(CV16LN.helpEle, -1)
+        If Not Game.IsControlJustPressed(0, 58) Then
+            Return z
+        End If
         Dim target As Single = If(z = 0, DoorOpenZ, 0)
         Dim stepZ As Single = If(z = 0, DoorStep, -DoorStep)
         If Not door = Nothing Then
