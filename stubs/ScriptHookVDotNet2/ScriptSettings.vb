@@ -1,5 +1,5 @@
 ' Stand-in for the script host's GTA.ScriptSettings: the keys of an ini file by section. A missing
-' file holds no key, so every GetValue returns its default.
+' file holds no key, so every GetValue returns its default, as it does for a value that does not convert.
 Imports System.Globalization
 Imports System.IO
 
@@ -31,7 +31,11 @@ Namespace GTA
         Public Function GetValue(Of T)(section As String, name As String, defaultvalue As T) As T
             Dim value As String = Nothing
             If Not values.TryGetValue(section & "]" & name, value) Then Return defaultvalue
-            Return CType(Convert.ChangeType(value, GetType(T), CultureInfo.InvariantCulture), T)
+            Try
+                Return CType(Convert.ChangeType(value, GetType(T), CultureInfo.InvariantCulture), T)
+            Catch ex As Exception
+                Return defaultvalue
+            End Try
         End Function
     End Class
 End Namespace
