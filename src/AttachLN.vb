@@ -329,33 +329,39 @@ Public Class AttachLN
             ' value.
             If Config.GetValue(Of Int32)("VEHICLELOADERLN", "MISC_F", 1) = 1 Then
                 Script.Wait(500)
-                If misc_fV = Nothing = False Then misc_fV.Delete()
-                misc_fV = World.CreateVehicle("j31b", Ship.Position)
-                Helper.AttachTo(misc_fV, Ship, Ship.GetBoneIndex("misc_f"), New Vector3(0, 0, j31b), Vector3.Zero)
-                ' Stores the game text entry for the model. The parking path stores FriendlyName
-                ' instead.
-                misc_f = Game.GetGXTEntry("j31b")
+                If misc_fV = Nothing = False Then misc_fV.Delete() : misc_fV = Nothing : misc_f = "Empty"
+                If Helper.DoesModelExist("j31b") Then
+                    misc_fV = World.CreateVehicle("j31b", Ship.Position)
+                    Helper.AttachTo(misc_fV, Ship, Ship.GetBoneIndex("misc_f"), New Vector3(0, 0, j31b), Vector3.Zero)
+                    ' Stores the game text entry for the model. The parking path stores FriendlyName
+                    ' instead.
+                    misc_f = Game.GetGXTEntry("j31b")
+                End If
             End If
 
             If Config.GetValue(Of Int32)("VEHICLELOADERLN", "MISC_G", 1) = 1 Then
                 Script.Wait(500)
-                If misc_gV = Nothing = False Then misc_gV.Delete()
-                misc_gV = World.CreateVehicle("j31b", Ship.Position)
-                Helper.AttachTo(misc_gV, Ship, Ship.GetBoneIndex("misc_g"), New Vector3(0, 0, j31b), Vector3.Zero)
-                misc_g = Game.GetGXTEntry("j31b")
+                If misc_gV = Nothing = False Then misc_gV.Delete() : misc_gV = Nothing : misc_g = "Empty"
+                If Helper.DoesModelExist("j31b") Then
+                    misc_gV = World.CreateVehicle("j31b", Ship.Position)
+                    Helper.AttachTo(misc_gV, Ship, Ship.GetBoneIndex("misc_g"), New Vector3(0, 0, j31b), Vector3.Zero)
+                    misc_g = Game.GetGXTEntry("j31b")
+                End If
             End If
 
             If Config.GetValue(Of Int32)("VEHICLELOADERLN", "MISC_H", 1) = 1 Then
                 Script.Wait(500)
-                If misc_hV = Nothing = False Then misc_hV.Delete()
-                misc_hV = World.CreateVehicle("j15a", Ship.Position)
-                Helper.AttachTo(misc_hV, Ship, Ship.GetBoneIndex("misc_h"), New Vector3(0, 0, AttachLN.j15a), Vector3.Zero)
-                misc_h = Game.GetGXTEntry("j15a")
+                If misc_hV = Nothing = False Then misc_hV.Delete() : misc_hV = Nothing : misc_h = "Empty"
+                If Helper.DoesModelExist("j15a") Then
+                    misc_hV = World.CreateVehicle("j15a", Ship.Position)
+                    Helper.AttachTo(misc_hV, Ship, Ship.GetBoneIndex("misc_h"), New Vector3(0, 0, AttachLN.j15a), Vector3.Zero)
+                    misc_h = Game.GetGXTEntry("j15a")
+                End If
             End If
 
             If Config.GetValue(Of Int32)("VEHICLELOADERLN", "MISC_I", 1) = 1 Then
                 Script.Wait(500)
-                If misc_iV = Nothing = False Then misc_iV.Delete()
+                If misc_iV = Nothing = False Then misc_iV.Delete() : misc_iV = Nothing : misc_i = "Empty"
                 ' This slot spawns only when Helper.DoesModelExist reports the model.
                 If Helper.DoesModelExist("j15a") Then
                     misc_iV = World.CreateVehicle("j15a", Ship.Position)
@@ -366,7 +372,7 @@ Public Class AttachLN
 
             If Config.GetValue(Of Int32)("VEHICLELOADERLN", "MISC_J", 1) = 1 Then
                 Script.Wait(500)
-                If misc_jV = Nothing = False Then misc_jV.Delete()
+                If misc_jV = Nothing = False Then misc_jV.Delete() : misc_jV = Nothing : misc_j = "Empty"
                 If Helper.DoesModelExist("j15a") Then
                     misc_jV = World.CreateVehicle("j15a", Ship.Position)
                     Helper.AttachTo(misc_jV, Ship, Ship.GetBoneIndex("misc_j"), New Vector3(0, 0, j15a), Vector3.Zero)
@@ -376,7 +382,7 @@ Public Class AttachLN
 
             If Config.GetValue(Of Int32)("VEHICLELOADERLN", "MISC_K", 1) = 1 Then
                 Script.Wait(500)
-                If misc_kV = Nothing = False Then misc_kV.Delete()
+                If misc_kV = Nothing = False Then misc_kV.Delete() : misc_kV = Nothing : misc_k = "Empty"
                 If Helper.DoesModelExist("mh65c") Then
                     misc_kV = World.CreateVehicle("mh65c", Ship.Position)
                     Helper.AttachTo(misc_kV, Ship, Ship.GetBoneIndex("misc_k"), New Vector3(0, 0, mh65c), Vector3.Zero)
@@ -386,23 +392,27 @@ Public Class AttachLN
 
             If Config.GetValue(Of Int32)("VEHICLELOADERLN", "MISC_M", 1) = 1 Then
                 Script.Wait(500)
-                If misc_mV = Nothing = False Then misc_mV.Delete()
-                misc_mV = World.CreateVehicle("j31b", Ship.Position)
-                Helper.AttachTo(misc_mV, Ship, Ship.GetBoneIndex("misc_m"), New Vector3(0, 0, j31b), Vector3.Zero)
-                misc_m = Game.GetGXTEntry("j31b")
+                If misc_mV = Nothing = False Then misc_mV.Delete() : misc_mV = Nothing : misc_m = "Empty"
+                If Helper.DoesModelExist("j31b") Then
+                    misc_mV = World.CreateVehicle("j31b", Ship.Position)
+                    Helper.AttachTo(misc_mV, Ship, Ship.GetBoneIndex("misc_m"), New Vector3(0, 0, j31b), Vector3.Zero)
+                    misc_m = Game.GetGXTEntry("j31b")
+                End If
             End If
 
             If Config.GetValue(Of Int32)("VEHICLELOADERLN", "MISC_N", 1) = 1 Then
                 Script.Wait(500)
-                If misc_nV = Nothing = False Then misc_nV.Delete()
-                misc_nV = World.CreateVehicle("j31b", Ship.Position)
-                Helper.AttachTo(misc_nV, Ship, Ship.GetBoneIndex("misc_n"), New Vector3(0, 0, j31b), Vector3.Zero)
-                misc_n = Game.GetGXTEntry("j31b")
+                If misc_nV = Nothing = False Then misc_nV.Delete() : misc_nV = Nothing : misc_n = "Empty"
+                If Helper.DoesModelExist("j31b") Then
+                    misc_nV = World.CreateVehicle("j31b", Ship.Position)
+                    Helper.AttachTo(misc_nV, Ship, Ship.GetBoneIndex("misc_n"), New Vector3(0, 0, j31b), Vector3.Zero)
+                    misc_n = Game.GetGXTEntry("j31b")
+                End If
             End If
 
             If Config.GetValue(Of Int32)("VEHICLELOADERLN", "MISC_O", 1) = 1 Then
                 Script.Wait(500)
-                If misc_oV = Nothing = False Then misc_oV.Delete()
+                If misc_oV = Nothing = False Then misc_oV.Delete() : misc_oV = Nothing : misc_o = "Empty"
                 If Helper.DoesModelExist("mh65c") Then
                     misc_oV = World.CreateVehicle("mh65c", Ship.Position)
                     Helper.AttachTo(misc_oV, Ship, Ship.GetBoneIndex("misc_o"), New Vector3(0, 0, mh65c), Vector3.Zero)

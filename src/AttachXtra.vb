@@ -255,7 +255,7 @@ Public Class AttachXtra
                 Wait(500)
                 ' The current occupant is deleted before a new one is spawned, so a second call
                 ' does not leave two aircraft on the spot.
-                If misc_aV IsNot Nothing Then misc_aV.Delete()
+                If misc_aV IsNot Nothing Then misc_aV.Delete() : misc_aV = Nothing : misc_a = "Empty"
                 ' The z offset used for each model comes from AttachLN.
                 If Helper.DoesModelExist("haitun") Then
                     misc_aV = World.CreateVehicle("haitun", Ship.Position)
@@ -268,7 +268,7 @@ Public Class AttachXtra
 
             If Config.GetValue(Of Integer)("VEHICLELOADERXT", "MISC_B", 1) = 1 Then
                 Wait(500)
-                If misc_bV IsNot Nothing Then misc_bV.Delete()
+                If misc_bV IsNot Nothing Then misc_bV.Delete() : misc_bV = Nothing : misc_b = "Empty"
                 If Helper.DoesModelExist("haitun") Then
                     misc_bV = World.CreateVehicle("haitun", Ship.Position)
                     Helper.AttachTo(misc_bV, Ship, Ship.GetBoneIndex("misc_b"), New Vector3(0, 0, AttachLN.haitun), Vector3.Zero)
@@ -278,39 +278,47 @@ Public Class AttachXtra
 
             If Config.GetValue(Of Integer)("VEHICLELOADERXT", "MISC_C", 1) = 1 Then
                 Wait(500)
-                If misc_cV IsNot Nothing Then misc_cV.Delete()
-                misc_cV = World.CreateVehicle("j31b", Ship.Position)
-                Helper.AttachTo(misc_cV, Ship, Ship.GetBoneIndex("misc_c"), New Vector3(0, 0, AttachLN.j31b), Vector3.Zero)
-                misc_c = Game.GetGXTEntry("j31b")
+                If misc_cV IsNot Nothing Then misc_cV.Delete() : misc_cV = Nothing : misc_c = "Empty"
+                If Helper.DoesModelExist("j31b") Then
+                    misc_cV = World.CreateVehicle("j31b", Ship.Position)
+                    Helper.AttachTo(misc_cV, Ship, Ship.GetBoneIndex("misc_c"), New Vector3(0, 0, AttachLN.j31b), Vector3.Zero)
+                    misc_c = Game.GetGXTEntry("j31b")
+                End If
             End If
 
             If Config.GetValue(Of Integer)("VEHICLELOADERXT", "MISC_D", 1) = 1 Then
                 Wait(500)
-                If misc_dV IsNot Nothing Then misc_dV.Delete()
-                misc_dV = World.CreateVehicle("j31b", Ship.Position)
-                Helper.AttachTo(misc_dV, Ship, Ship.GetBoneIndex("misc_d"), New Vector3(0, 0, AttachLN.j31b), Vector3.Zero)
-                misc_d = Game.GetGXTEntry("j31b")
+                If misc_dV IsNot Nothing Then misc_dV.Delete() : misc_dV = Nothing : misc_d = "Empty"
+                If Helper.DoesModelExist("j31b") Then
+                    misc_dV = World.CreateVehicle("j31b", Ship.Position)
+                    Helper.AttachTo(misc_dV, Ship, Ship.GetBoneIndex("misc_d"), New Vector3(0, 0, AttachLN.j31b), Vector3.Zero)
+                    misc_d = Game.GetGXTEntry("j31b")
+                End If
             End If
 
             If Config.GetValue(Of Integer)("VEHICLELOADERXT", "MISC_E", 1) = 1 Then
                 Wait(500)
-                If misc_eV IsNot Nothing Then misc_eV.Delete()
-                misc_eV = World.CreateVehicle("j31b", Ship.Position)
-                Helper.AttachTo(misc_eV, Ship, Ship.GetBoneIndex("misc_e"), New Vector3(0, 0, AttachLN.j31b), Vector3.Zero)
-                misc_e = Game.GetGXTEntry("j31b")
+                If misc_eV IsNot Nothing Then misc_eV.Delete() : misc_eV = Nothing : misc_e = "Empty"
+                If Helper.DoesModelExist("j31b") Then
+                    misc_eV = World.CreateVehicle("j31b", Ship.Position)
+                    Helper.AttachTo(misc_eV, Ship, Ship.GetBoneIndex("misc_e"), New Vector3(0, 0, AttachLN.j31b), Vector3.Zero)
+                    misc_e = Game.GetGXTEntry("j31b")
+                End If
             End If
 
             If Config.GetValue(Of Integer)("VEHICLELOADERXT", "MISC_F", 1) = 1 Then
                 Wait(500)
-                If misc_fV IsNot Nothing Then misc_fV.Delete()
-                misc_fV = World.CreateVehicle("j31b", Ship.Position)
-                Helper.AttachTo(misc_fV, Ship, Ship.GetBoneIndex("misc_f"), New Vector3(0, 0, AttachLN.j31b), Vector3.Zero)
-                misc_f = Game.GetGXTEntry("j31b")
+                If misc_fV IsNot Nothing Then misc_fV.Delete() : misc_fV = Nothing : misc_f = "Empty"
+                If Helper.DoesModelExist("j31b") Then
+                    misc_fV = World.CreateVehicle("j31b", Ship.Position)
+                    Helper.AttachTo(misc_fV, Ship, Ship.GetBoneIndex("misc_f"), New Vector3(0, 0, AttachLN.j31b), Vector3.Zero)
+                    misc_f = Game.GetGXTEntry("j31b")
+                End If
             End If
 
             If Config.GetValue(Of Integer)("VEHICLELOADERXT", "MISC_G", 1) = 1 Then
                 Wait(500)
-                If misc_gV IsNot Nothing Then misc_gV.Delete()
+                If misc_gV IsNot Nothing Then misc_gV.Delete() : misc_gV = Nothing : misc_g = "Empty"
                 If Helper.DoesModelExist("j15a") Then
                     misc_gV = World.CreateVehicle("j15a", Ship.Position)
                     Helper.AttachTo(misc_gV, Ship, Ship.GetBoneIndex("misc_g"), New Vector3(0, 0, AttachLN.j15a), Vector3.Zero)
@@ -320,7 +328,7 @@ Public Class AttachXtra
 
             If Config.GetValue(Of Integer)("VEHICLELOADERXT", "MISC_H", 1) = 1 Then
                 Wait(500)
-                If misc_hV IsNot Nothing Then misc_hV.Delete()
+                If misc_hV IsNot Nothing Then misc_hV.Delete() : misc_hV = Nothing : misc_h = "Empty"
                 If Helper.DoesModelExist("j15a") Then
                     misc_hV = World.CreateVehicle("j15a", Ship.Position)
                     Helper.AttachTo(misc_hV, Ship, Ship.GetBoneIndex("misc_h"), New Vector3(0, 0, AttachLN.j15a), Vector3.Zero)
@@ -330,7 +338,7 @@ Public Class AttachXtra
 
             If Config.GetValue(Of Integer)("VEHICLELOADERXT", "MISC_I", 1) = 1 Then
                 Wait(500)
-                If misc_iV IsNot Nothing Then misc_iV.Delete()
+                If misc_iV IsNot Nothing Then misc_iV.Delete() : misc_iV = Nothing : misc_i = "Empty"
                 If Helper.DoesModelExist("j15a") Then
                     misc_iV = World.CreateVehicle("j15a", Ship.Position)
                     Helper.AttachTo(misc_iV, Ship, Ship.GetBoneIndex("misc_i"), New Vector3(0, 0, AttachLN.j15a), Vector3.Zero)
@@ -340,7 +348,7 @@ Public Class AttachXtra
 
             If Config.GetValue(Of Integer)("VEHICLELOADERXT", "MISC_J", 1) = 1 Then
                 Wait(500)
-                If misc_jV IsNot Nothing Then misc_jV.Delete()
+                If misc_jV IsNot Nothing Then misc_jV.Delete() : misc_jV = Nothing : misc_j = "Empty"
                 If Helper.DoesModelExist("j15a") Then
                     misc_jV = World.CreateVehicle("j15a", Ship.Position)
                     Helper.AttachTo(misc_jV, Ship, Ship.GetBoneIndex("misc_j"), New Vector3(0, 0, AttachLN.j15a), Vector3.Zero)
@@ -350,7 +358,7 @@ Public Class AttachXtra
 
             If Config.GetValue(Of Integer)("VEHICLELOADERXT", "MISC_K", 1) = 1 Then
                 Wait(500)
-                If misc_kV IsNot Nothing Then misc_kV.Delete()
+                If misc_kV IsNot Nothing Then misc_kV.Delete() : misc_kV = Nothing : misc_k = "Empty"
                 If Helper.DoesModelExist("haitun") Then
                     misc_kV = World.CreateVehicle("haitun", Ship.Position)
                     Helper.AttachTo(misc_kV, Ship, Ship.GetBoneIndex("misc_k"), New Vector3(0, 0, AttachLN.haitun), Vector3.Zero)
@@ -360,7 +368,7 @@ Public Class AttachXtra
 
             If Config.GetValue(Of Integer)("VEHICLELOADERXT", "MISC_M", 1) = 1 Then
                 Wait(500)
-                If misc_mV IsNot Nothing Then misc_mV.Delete()
+                If misc_mV IsNot Nothing Then misc_mV.Delete() : misc_mV = Nothing : misc_m = "Empty"
                 If Helper.DoesModelExist("haitun") Then
                     misc_mV = World.CreateVehicle("haitun", Ship.Position)
                     Helper.AttachTo(misc_mV, Ship, Ship.GetBoneIndex("misc_m"), New Vector3(0, 0, AttachLN.haitun), Vector3.Zero)
@@ -370,7 +378,7 @@ Public Class AttachXtra
 
             If Config.GetValue(Of Integer)("VEHICLELOADERXT", "MISC_N", 1) = 1 Then
                 Wait(500)
-                If misc_nV IsNot Nothing Then misc_nV.Delete()
+                If misc_nV IsNot Nothing Then misc_nV.Delete() : misc_nV = Nothing : misc_n = "Empty"
                 If Helper.DoesModelExist("mh65c") Then
                     misc_nV = World.CreateVehicle("mh65c", Ship.Position)
                     Helper.AttachTo(misc_nV, Ship, Ship.GetBoneIndex("misc_n"), New Vector3(0, 0, AttachLN.mh65c), Vector3.Zero)
@@ -380,7 +388,7 @@ Public Class AttachXtra
 
             If Config.GetValue(Of Integer)("VEHICLELOADERXT", "MISC_O", 1) = 1 Then
                 Wait(500)
-                If misc_oV IsNot Nothing Then misc_oV.Delete()
+                If misc_oV IsNot Nothing Then misc_oV.Delete() : misc_oV = Nothing : misc_o = "Empty"
                 If Helper.DoesModelExist("mh65c") Then
                     misc_oV = World.CreateVehicle("mh65c", Ship.Position)
                     Helper.AttachTo(misc_oV, Ship, Ship.GetBoneIndex("misc_o"), New Vector3(0, 0, AttachLN.mh65c), Vector3.Zero)

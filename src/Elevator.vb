@@ -357,6 +357,8 @@ Public Class CV16LN
             ele_front_prop = World.CreateProp(ele_front, liaoning.Position, True, False)
 
             Helper.AttachTo(ele_front_prop, liaoning, liaoning.GetBoneIndex("mod_col_1"), Vector3.Zero, Vector3.Zero)
+            ' A new part starts at rest, so its stored height does too.
+            ele_front_Z = 0
             Wait(500)
 
             If Not ele_rear_prop = Nothing Then
@@ -365,6 +367,7 @@ Public Class CV16LN
             ele_rear_prop = World.CreateProp(ele_rear, liaoning.Position, True, False)
 
             Helper.AttachTo(ele_rear_prop, liaoning, liaoning.GetBoneIndex("mod_col_2"), Vector3.Zero, Vector3.Zero)
+            ele_rear_Z = 0
             Wait(500)
 
             'guide plates
@@ -375,6 +378,7 @@ Public Class CV16LN
             plate_left_prop = World.CreateProp(gde_plate_left, liaoning.Position, True, False)
 
             Helper.AttachTo(plate_left_prop, liaoning, liaoning.GetBoneIndex("mod_col_5"), Vector3.Zero, Vector3.Zero)
+            plate_left_Z = 0
             Wait(500)
 
             If Not plate_right_prop = Nothing Then
@@ -383,6 +387,7 @@ Public Class CV16LN
             plate_right_prop = World.CreateProp(gde_plate_right, liaoning.Position, True, False)
 
             Helper.AttachTo(plate_right_prop, liaoning, liaoning.GetBoneIndex("misc_a"), Vector3.Zero, Vector3.Zero)
+            plate_right_Z = 0
             Wait(500)
 
             If Not plate_rear_prop = Nothing Then
@@ -391,6 +396,7 @@ Public Class CV16LN
             plate_rear_prop = World.CreateProp(gde_plate_rear, liaoning.Position, True, False)
 
             Helper.AttachTo(plate_rear_prop, liaoning, liaoning.GetBoneIndex("misc_b"), Vector3.Zero, Vector3.Zero)
+            plate_rear_Z = 0
             Wait(500)
 
             'garage doors
@@ -402,6 +408,7 @@ Public Class CV16LN
 
             ' The doors sit 20 units along the bone's negative Y axis, not at the bone itself.
             Helper.AttachTo(GarageDoors.grg_doorf_prop, liaoning, liaoning.GetBoneIndex("mod_col_3"), New Vector3(0, -20, 0), Vector3.Zero)
+            GarageDoors.grg_doorf_Z = 0
             Wait(500)
 
             If Not GarageDoors.grg_doorr_prop = Nothing Then
@@ -410,6 +417,7 @@ Public Class CV16LN
             GarageDoors.grg_doorr_prop = World.CreateProp(GarageDoors.grg_door_r, liaoning.Position, True, False)
 
             Helper.AttachTo(GarageDoors.grg_doorr_prop, liaoning, liaoning.GetBoneIndex("mod_col_4"), New Vector3(0, -20, 0), Vector3.Zero)
+            GarageDoors.grg_doorr_Z = 0
             Wait(500)
 
             If Not slow_down_prop = Nothing Then

@@ -21,8 +21,8 @@ Public Class GarageDoors
     Const DoorOpenZ As Single = 8
     Const DoorStep As Single = 0.0625F
 
-    Public grg_doorf_Z As Single = 0
-    Public grg_doorr_Z As Single = 0
+    Public Shared grg_doorf_Z As Single = 0
+    Public Shared grg_doorr_Z As Single = 0
 
     Public Sub OnTick(o As Object, e As EventArgs) Handles MyClass.Tick
         Try

@@ -35,9 +35,10 @@ Public Class AircraftTests
             File.WriteAllText(ini, shipped)
         End Try
         GameState.Models.Remove(New Model("mh65c").Hash)
+        GameState.Models.Remove(New Model("j31b").Hash)
         Run("frames 1000")
-        Assert.Equal("nothing, j31b (0, 0, 1.6), nothing", Slots("", "misc_f misc_g misc_k"))
-        Assert.Equal("haitun (0, 0, 1.15), nothing, j31b (0, 0, 1.6), nothing", Slots("hangar ", "misc_a misc_c misc_d misc_n"))
+        Assert.Equal("nothing, nothing, j15a (0, 0, 2.2), nothing", Slots("", "misc_f misc_g misc_h misc_k"))
+        Assert.Equal("haitun (0, 0, 1.15), nothing, nothing, j15a (0, 0, 2.2), nothing", Slots("hangar ", "misc_a misc_c misc_d misc_g misc_n"))
         Assert.Contains(HelpText("Hook J-20"), Run("vehicle j20", "goto misc_f", "frames 1"))
         Assert.Contains(HelpText("Hook J-20"), Run("goto hangar misc_c", "frames 1"))
     End Sub
