@@ -43,7 +43,7 @@ Public Class AttachXtra
     Public Shared misc_oV As Vehicle = Nothing
 
     ''' <summary>
-    ''' Loaded once when the class is first used. Only c reads it, for the spot toggles.
+    ''' Loaded once when the class is first used. Only spawnDefault reads it, for the spot toggles.
     ''' </summary>
     Shared Config As ScriptSettings = ScriptSettings.Load("scripts\TELDAZA-CV16LN.ini")
     Public Shared PlayerChar As Ped, Ship As Vehicle
@@ -248,7 +248,7 @@ Public Class AttachXtra
     ''' counts as 1. It reads Ship, so it must run after OnTick has set it. One Try covers every
     ''' spot, so an exception skips the spots that follow it.
     ''' </summary>
-    Public Shared Sub c()
+    Public Shared Sub spawnDefault()
         Try
             If Config.GetValue(Of Integer)("VEHICLELOADERXT", "MISC_A", 1) = 1 Then
                 ' Each enabled spot pauses 500 ms, so all fourteen take at least 7 seconds.

@@ -441,7 +441,7 @@ Public Class CV16LN
 
             ' These calls run after every part is attached and before the plate is marked ready.
             AttachLN.spawnDefault()
-            AttachXtra.c()
+            AttachXtra.spawnDefault()
 
             ' This is set last, so if any earlier step throws, the plate stays unchanged and the
             ' next tick retries the whole attach.
