@@ -114,7 +114,7 @@ Public Class CV16LN
                 'elevators
                 If World.GetDistance(liaoning.GetBoneCoord("mod_col_3"), player.Position) <= 15 Or _
                 World.GetDistance(liaoning.GetBoneCoord("mod_col_1"), player.Position) <= 15 Then
-                    If Game.IsControlJustPressed(0, 74) Then
+                    If Game.IsControlJustPressed(0, GTA.Control.VehicleHeadlight) Then
                         ' Select Case compares exact Single values. Only exactly 0 or exactly -11
                         ' reacts to a key press, which is why each branch ends by assigning the
                         ' exact end value.
@@ -149,7 +149,7 @@ Public Class CV16LN
                 End If
                 If World.GetDistance(liaoning.GetBoneCoord("mod_col_4"), player.Position) <= 15 Or _
                 World.GetDistance(liaoning.GetBoneCoord("mod_col_2"), player.Position) <= 15 Then
-                    If Game.IsControlJustPressed(0, 74) Then
+                    If Game.IsControlJustPressed(0, GTA.Control.VehicleHeadlight) Then
                         Select Case ele_rear_Z
                             Case 0
                                 If Not ele_rear_prop = Nothing Then
@@ -177,9 +177,9 @@ Public Class CV16LN
                     ' Help text has to be shown again every frame while the player stays within 10
                     ' units.
                     Helper.DisplayHelpTextThisFrame(helpGP, -1)
-                    ' Control 74 also drives both elevators. A player within range of several
-                    ' parts moves each of them in turn on one press.
-                    If Game.IsControlJustPressed(0, 74) Then
+                    ' The headlight control also drives both elevators. A player within range of
+                    ' several parts moves each of them in turn on one press.
+                    If Game.IsControlJustPressed(0, GTA.Control.VehicleHeadlight) Then
                         Select Case plate_left_Z
                             Case 0
                                 If Not plate_left_prop = Nothing Then
@@ -212,7 +212,7 @@ Public Class CV16LN
                 End If
                 If World.GetDistance(liaoning.GetBoneCoord("misc_a"), player.Position) <= 10 Then
                     Helper.DisplayHelpTextThisFrame(helpGP, -1)
-                    If Game.IsControlJustPressed(0, 74) Then
+                    If Game.IsControlJustPressed(0, GTA.Control.VehicleHeadlight) Then
                         Select Case plate_right_Z
                             Case 0
                                 If Not plate_right_prop = Nothing Then
@@ -238,7 +238,7 @@ Public Class CV16LN
 
                 If World.GetDistance(liaoning.GetBoneCoord("misc_b"), player.Position) <= 10 Then
                     Helper.DisplayHelpTextThisFrame(helpGP, -1)
-                    If Game.IsControlJustPressed(0, 74) Then
+                    If Game.IsControlJustPressed(0, GTA.Control.VehicleHeadlight) Then
                         Select Case plate_rear_Z
                             Case 0
                                 If Not plate_rear_prop = Nothing Then

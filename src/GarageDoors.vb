@@ -37,8 +37,8 @@ Public Class GarageDoors
 
     ''' <summary>
     ''' Within 15 of the door's bone or of its elevator's, as for CV16LN's elevators, the help text
-    ''' shows, and control 58 opens a closed door or closes an open one, a step each frame. Returns
-    ''' the door's new height.
+    ''' shows, and the grenade control opens a closed door or closes an open one, a step each frame.
+    ''' Returns the door's new height.
     ''' </summary>
     Private Function UseDoor(door As Prop, bone As String, elevatorBone As String, z As Single) As Single
         If World.GetDistance(CV16LN.liaoning.GetBoneCoord(bone), CV16LN.player.Position) > 15 And _
@@ -46,7 +46,7 @@ Public Class GarageDoors
             Return z
         End If
         Helper.DisplayHelpTextThisFrame(CV16LN.helpEle, -1)
-        If Not Game.IsControlJustPressed(0, 58) Then
+        If Not Game.IsControlJustPressed(0, Control.ThrowGrenade) Then
             Return z
         End If
         Dim target As Single = If(z = 0, DoorOpenZ, 0)
