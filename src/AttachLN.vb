@@ -106,69 +106,68 @@ Public Class AttachLN
         Try
             AttachLN.PlayerChar = CV16LN.player
             AttachLN.Ship = CV16LN.liaoning
-            ' Parses as (Ship = Nothing) = False, so everything below runs only while the carrier
-            ' exists. The same pattern on the slot vehicles below means "is set".
-            If AttachLN.Ship = Nothing = False Then
+            ' Everything below runs only while the carrier exists.
+            If AttachLN.Ship <> Nothing Then
                 ' A wrecked aircraft that is still attached is released without putting the player
                 ' in it, and its slot is freed. A dead vehicle that is no longer attached keeps
                 ' its slot name.
-                If misc_fV = Nothing = False AndAlso misc_fV.IsDead Then
+                If misc_fV <> Nothing AndAlso misc_fV.IsDead Then
                     If misc_fV.IsAttachedTo(Ship) Then
                         DetachVehicle(misc_fV, False)
                         misc_f = "Empty"
                     End If
                 End If
 
-                If misc_gV = Nothing = False AndAlso misc_gV.IsDead Then
+                If misc_gV <> Nothing AndAlso misc_gV.IsDead Then
                     If misc_gV.IsAttachedTo(Ship) Then
                         DetachVehicle(misc_gV, False)
                         misc_g = "Empty"
                     End If
                 End If
 
-                If misc_hV = Nothing = False AndAlso misc_hV.IsDead Then
+                If misc_hV <> Nothing AndAlso misc_hV.IsDead Then
                     If misc_hV.IsAttachedTo(Ship) Then
                         DetachVehicle(misc_hV, False)
                         misc_h = "Empty"
                     End If
                 End If
 
-                If misc_iV = Nothing = False AndAlso misc_iV.IsDead Then
+                If misc_iV <> Nothing AndAlso misc_iV.IsDead Then
                     If misc_iV.IsAttachedTo(Ship) Then
                         DetachVehicle(misc_iV, False)
                         misc_i = "Empty"
                     End If
                 End If
 
-                If misc_jV = Nothing = False AndAlso misc_jV.IsDead Then
+                If misc_jV <> Nothing AndAlso misc_jV.IsDead Then
                     If misc_jV.IsAttachedTo(Ship) Then
                         DetachVehicle(misc_jV, False)
                         misc_j = "Empty"
                     End If
                 End If
 
-                If misc_kV = Nothing = False AndAlso misc_kV.IsDead Then
+                If misc_kV <> Nothing AndAlso misc_kV.IsDead Then
                     If misc_kV.IsAttachedTo(Ship) Then
                         DetachVehicle(misc_kV, False)
                         misc_k = "Empty"
                     End If
                 End If
 
-                If misc_mV = Nothing = False AndAlso misc_mV.IsDead Then
+                If misc_mV <> Nothing AndAlso misc_mV.IsDead Then
                     If misc_mV.IsAttachedTo(Ship) Then
                         DetachVehicle(misc_mV, False)
                         misc_m = "Empty"
                     End If
                 End If
 
-                If misc_nV = Nothing = False AndAlso misc_nV.IsDead Then
+                If misc_nV <> Nothing AndAlso misc_nV.IsDead Then
                     If misc_nV.IsAttachedTo(Ship) Then
                         DetachVehicle(misc_nV, False)
                         misc_n = "Empty"
                     End If
                 End If
 
-                If misc_oV = Nothing = False AndAlso misc_oV.IsDead Then
+                If misc_oV <> Nothing AndAlso misc_oV.IsDead Then
                     If misc_oV.IsAttachedTo(Ship) Then
                         DetachVehicle(misc_oV, False)
                         misc_o = "Empty"
@@ -329,7 +328,7 @@ Public Class AttachLN
             ' value.
             If Config.GetValue(Of Int32)("VEHICLELOADERLN", "MISC_F", 1) = 1 Then
                 Script.Wait(500)
-                If misc_fV = Nothing = False Then misc_fV.Delete() : misc_fV = Nothing : misc_f = "Empty"
+                If misc_fV <> Nothing Then misc_fV.Delete() : misc_fV = Nothing : misc_f = "Empty"
                 If Helper.DoesModelExist("j31b") Then
                     misc_fV = World.CreateVehicle("j31b", Ship.Position)
                     Helper.AttachTo(misc_fV, Ship, Ship.GetBoneIndex("misc_f"), New Vector3(0, 0, j31b), Vector3.Zero)
@@ -341,7 +340,7 @@ Public Class AttachLN
 
             If Config.GetValue(Of Int32)("VEHICLELOADERLN", "MISC_G", 1) = 1 Then
                 Script.Wait(500)
-                If misc_gV = Nothing = False Then misc_gV.Delete() : misc_gV = Nothing : misc_g = "Empty"
+                If misc_gV <> Nothing Then misc_gV.Delete() : misc_gV = Nothing : misc_g = "Empty"
                 If Helper.DoesModelExist("j31b") Then
                     misc_gV = World.CreateVehicle("j31b", Ship.Position)
                     Helper.AttachTo(misc_gV, Ship, Ship.GetBoneIndex("misc_g"), New Vector3(0, 0, j31b), Vector3.Zero)
@@ -351,7 +350,7 @@ Public Class AttachLN
 
             If Config.GetValue(Of Int32)("VEHICLELOADERLN", "MISC_H", 1) = 1 Then
                 Script.Wait(500)
-                If misc_hV = Nothing = False Then misc_hV.Delete() : misc_hV = Nothing : misc_h = "Empty"
+                If misc_hV <> Nothing Then misc_hV.Delete() : misc_hV = Nothing : misc_h = "Empty"
                 If Helper.DoesModelExist("j15a") Then
                     misc_hV = World.CreateVehicle("j15a", Ship.Position)
                     Helper.AttachTo(misc_hV, Ship, Ship.GetBoneIndex("misc_h"), New Vector3(0, 0, AttachLN.j15a), Vector3.Zero)
@@ -361,7 +360,7 @@ Public Class AttachLN
 
             If Config.GetValue(Of Int32)("VEHICLELOADERLN", "MISC_I", 1) = 1 Then
                 Script.Wait(500)
-                If misc_iV = Nothing = False Then misc_iV.Delete() : misc_iV = Nothing : misc_i = "Empty"
+                If misc_iV <> Nothing Then misc_iV.Delete() : misc_iV = Nothing : misc_i = "Empty"
                 ' This slot spawns only when Helper.DoesModelExist reports the model.
                 If Helper.DoesModelExist("j15a") Then
                     misc_iV = World.CreateVehicle("j15a", Ship.Position)
@@ -372,7 +371,7 @@ Public Class AttachLN
 
             If Config.GetValue(Of Int32)("VEHICLELOADERLN", "MISC_J", 1) = 1 Then
                 Script.Wait(500)
-                If misc_jV = Nothing = False Then misc_jV.Delete() : misc_jV = Nothing : misc_j = "Empty"
+                If misc_jV <> Nothing Then misc_jV.Delete() : misc_jV = Nothing : misc_j = "Empty"
                 If Helper.DoesModelExist("j15a") Then
                     misc_jV = World.CreateVehicle("j15a", Ship.Position)
                     Helper.AttachTo(misc_jV, Ship, Ship.GetBoneIndex("misc_j"), New Vector3(0, 0, j15a), Vector3.Zero)
@@ -382,7 +381,7 @@ Public Class AttachLN
 
             If Config.GetValue(Of Int32)("VEHICLELOADERLN", "MISC_K", 1) = 1 Then
                 Script.Wait(500)
-                If misc_kV = Nothing = False Then misc_kV.Delete() : misc_kV = Nothing : misc_k = "Empty"
+                If misc_kV <> Nothing Then misc_kV.Delete() : misc_kV = Nothing : misc_k = "Empty"
                 If Helper.DoesModelExist("mh65c") Then
                     misc_kV = World.CreateVehicle("mh65c", Ship.Position)
                     Helper.AttachTo(misc_kV, Ship, Ship.GetBoneIndex("misc_k"), New Vector3(0, 0, mh65c), Vector3.Zero)
@@ -392,7 +391,7 @@ Public Class AttachLN
 
             If Config.GetValue(Of Int32)("VEHICLELOADERLN", "MISC_M", 1) = 1 Then
                 Script.Wait(500)
-                If misc_mV = Nothing = False Then misc_mV.Delete() : misc_mV = Nothing : misc_m = "Empty"
+                If misc_mV <> Nothing Then misc_mV.Delete() : misc_mV = Nothing : misc_m = "Empty"
                 If Helper.DoesModelExist("j31b") Then
                     misc_mV = World.CreateVehicle("j31b", Ship.Position)
                     Helper.AttachTo(misc_mV, Ship, Ship.GetBoneIndex("misc_m"), New Vector3(0, 0, j31b), Vector3.Zero)
@@ -402,7 +401,7 @@ Public Class AttachLN
 
             If Config.GetValue(Of Int32)("VEHICLELOADERLN", "MISC_N", 1) = 1 Then
                 Script.Wait(500)
-                If misc_nV = Nothing = False Then misc_nV.Delete() : misc_nV = Nothing : misc_n = "Empty"
+                If misc_nV <> Nothing Then misc_nV.Delete() : misc_nV = Nothing : misc_n = "Empty"
                 If Helper.DoesModelExist("j31b") Then
                     misc_nV = World.CreateVehicle("j31b", Ship.Position)
                     Helper.AttachTo(misc_nV, Ship, Ship.GetBoneIndex("misc_n"), New Vector3(0, 0, j31b), Vector3.Zero)
@@ -412,7 +411,7 @@ Public Class AttachLN
 
             If Config.GetValue(Of Int32)("VEHICLELOADERLN", "MISC_O", 1) = 1 Then
                 Script.Wait(500)
-                If misc_oV = Nothing = False Then misc_oV.Delete() : misc_oV = Nothing : misc_o = "Empty"
+                If misc_oV <> Nothing Then misc_oV.Delete() : misc_oV = Nothing : misc_o = "Empty"
                 If Helper.DoesModelExist("mh65c") Then
                     misc_oV = World.CreateVehicle("mh65c", Ship.Position)
                     Helper.AttachTo(misc_oV, Ship, Ship.GetBoneIndex("misc_o"), New Vector3(0, 0, mh65c), Vector3.Zero)
@@ -430,14 +429,14 @@ Public Class AttachLN
     ''' were made persistent and would otherwise stay in the world.
     ''' </summary>
     Public Sub OnAbort() Handles MyBase.Aborted
-        If misc_fV = Nothing = False Then misc_fV.Delete()
-        If misc_gV = Nothing = False Then misc_gV.Delete()
-        If misc_hV = Nothing = False Then misc_hV.Delete()
-        If misc_iV = Nothing = False Then misc_iV.Delete()
-        If misc_jV = Nothing = False Then misc_jV.Delete()
-        If misc_kV = Nothing = False Then misc_kV.Delete()
-        If misc_mV = Nothing = False Then misc_mV.Delete()
-        If misc_nV = Nothing = False Then misc_nV.Delete()
-        If misc_oV = Nothing = False Then misc_oV.Delete()
+        If misc_fV <> Nothing Then misc_fV.Delete()
+        If misc_gV <> Nothing Then misc_gV.Delete()
+        If misc_hV <> Nothing Then misc_hV.Delete()
+        If misc_iV <> Nothing Then misc_iV.Delete()
+        If misc_jV <> Nothing Then misc_jV.Delete()
+        If misc_kV <> Nothing Then misc_kV.Delete()
+        If misc_mV <> Nothing Then misc_mV.Delete()
+        If misc_nV <> Nothing Then misc_nV.Delete()
+        If misc_oV <> Nothing Then misc_oV.Delete()
     End Sub
 End Class
