@@ -40,8 +40,8 @@ Public Class CV16LN
 
     Public slow_down_prop As Prop
 
-    Public Shared posoffset As New Vector3(0, 0, 0)
-    Public Shared rotoffset As New Vector3(0, 0, 0)
+    Public Shared posoffset As Vector3 = Vector3.Zero
+    Public Shared rotoffset As Vector3 = Vector3.Zero
 
     Public ele_front_Z As Single = 0
     Public ele_rear_Z As Single = 0
@@ -190,7 +190,7 @@ Public Class CV16LN
                                     ' at 2.9.
                                     Do Until plate_left_Z >= 2.75
                                         plate_left_Z += 0.1
-                                        Helper.AttachTo(plate_left_prop, liaoning, liaoning.GetBoneIndex("mod_col_5"), New Vector3(0, 0, 0), New Vector3(plate_left_Z * -20, 0, 0))
+                                        Helper.AttachTo(plate_left_prop, liaoning, liaoning.GetBoneIndex("mod_col_5"), Vector3.Zero, New Vector3(plate_left_Z * -20, 0, 0))
                                         Wait(1)
                                     Loop
                                 End If
@@ -202,7 +202,7 @@ Public Class CV16LN
                                     ' Case 0.
                                     Do Until plate_left_Z <= 0.1
                                         plate_left_Z -= 0.1
-                                        Helper.AttachTo(plate_left_prop, liaoning, liaoning.GetBoneIndex("mod_col_5"), New Vector3(0, 0, 0), New Vector3(plate_left_Z * -20, 0, 0))
+                                        Helper.AttachTo(plate_left_prop, liaoning, liaoning.GetBoneIndex("mod_col_5"), Vector3.Zero, New Vector3(plate_left_Z * -20, 0, 0))
                                         Wait(1)
                                     Loop
                                 End If
@@ -218,7 +218,7 @@ Public Class CV16LN
                                 If Not plate_right_prop = Nothing Then
                                     Do Until plate_right_Z >= 2.75
                                         plate_right_Z += 0.1
-                                        Helper.AttachTo(plate_right_prop, liaoning, liaoning.GetBoneIndex("misc_a"), New Vector3(0, 0, 0), New Vector3(plate_right_Z * -20, 0, 0))
+                                        Helper.AttachTo(plate_right_prop, liaoning, liaoning.GetBoneIndex("misc_a"), Vector3.Zero, New Vector3(plate_right_Z * -20, 0, 0))
                                         Wait(1)
                                     Loop
                                 End If
@@ -227,7 +227,7 @@ Public Class CV16LN
                                 If Not plate_right_prop = Nothing Then
                                     Do Until plate_right_Z <= 0.1
                                         plate_right_Z -= 0.1
-                                        Helper.AttachTo(plate_right_prop, liaoning, liaoning.GetBoneIndex("misc_a"), New Vector3(0, 0, 0), New Vector3(plate_right_Z * -20, 0, 0))
+                                        Helper.AttachTo(plate_right_prop, liaoning, liaoning.GetBoneIndex("misc_a"), Vector3.Zero, New Vector3(plate_right_Z * -20, 0, 0))
                                         Wait(1)
                                     Loop
                                 End If
@@ -244,7 +244,7 @@ Public Class CV16LN
                                 If Not plate_rear_prop = Nothing Then
                                     Do Until plate_rear_Z >= 2.75
                                         plate_rear_Z += 0.1
-                                        Helper.AttachTo(plate_rear_prop, liaoning, liaoning.GetBoneIndex("misc_b"), New Vector3(0, 0, 0), New Vector3(plate_rear_Z * -20, 0, 0))
+                                        Helper.AttachTo(plate_rear_prop, liaoning, liaoning.GetBoneIndex("misc_b"), Vector3.Zero, New Vector3(plate_rear_Z * -20, 0, 0))
                                         Wait(1)
                                     Loop
                                 End If
@@ -253,7 +253,7 @@ Public Class CV16LN
                                 If Not plate_rear_prop = Nothing Then
                                     Do Until plate_rear_Z <= 0.1
                                         plate_rear_Z -= 0.1
-                                        Helper.AttachTo(plate_rear_prop, liaoning, liaoning.GetBoneIndex("misc_b"), New Vector3(0, 0, 0), New Vector3(plate_rear_Z * -20, 0, 0))
+                                        Helper.AttachTo(plate_rear_prop, liaoning, liaoning.GetBoneIndex("misc_b"), Vector3.Zero, New Vector3(plate_rear_Z * -20, 0, 0))
                                         Wait(1)
                                     Loop
                                 End If
@@ -528,7 +528,7 @@ Public Class Funnels
 
                     ' The smoke rises by 0.6 units per unit of speed. For example, speed 10 lifts
                     ' it by 6.
-                    exhaust.SetOffsets(Vector3.Zero + New Vector3(0, 0, CV16LN.liaoning.Speed * 0.6), CV16LN.liaoning.Rotation)
+                    exhaust.SetOffsets(New Vector3(0, 0, CV16LN.liaoning.Speed * 0.6), CV16LN.liaoning.Rotation)
 
                 Else
                     ' Once the ship is dead, the effect is removed. The flag check in
